@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Data.SqlClient
 Imports System.Data.SQLite
-Imports NewCodes.My
 
 Public Class LiveUpdate
     Dim trans As SqlTransaction

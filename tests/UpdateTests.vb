@@ -24,11 +24,11 @@ Public Class UpdateTests
     Private Shared Function RunUpdate(extraSql As String, query As String) As String()
         Dim exe = Directory.GetFiles(Path.Combine(Root, "src", "bin"), "NewCodes.exe", SearchOption.AllDirectories)(0)
         Dim dir = Directory.CreateTempSubdirectory("newcodes").FullName
-        For Each file In Directory.GetFiles(Path.GetDirectoryName(exe))
-            System.IO.File.Copy(file, Path.Combine(dir, Path.GetFileName(file)))
+        For Each source In Directory.GetFiles(Path.GetDirectoryName(exe))
+            File.Copy(source, Path.Combine(dir, Path.GetFileName(source)))
         Next
         Directory.CreateDirectory(Path.Combine(dir, "Database"))
-        Run("sqlite3", "Database/lanveza.db3", System.IO.File.ReadAllText(Path.Combine(Root, "stubs", "database.sql")) & extraSql, dir)
+        Run("sqlite3", "Database/lanveza.db3", File.ReadAllText(Path.Combine(Root, "stubs", "database.sql")) & extraSql, dir)
         Run("xvfb-run", "-a mono NewCodes.exe", "", dir)
         Return Run("sqlite3", "Database/lanveza.db3 """ & query & """", "", dir).Split(vbLf, StringSplitOptions.RemoveEmptyEntries)
     End Function

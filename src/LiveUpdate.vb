@@ -50,9 +50,10 @@ Public Class LiveUpdate
             End Try
         End If
 
-        ' If opening fails, the form closes and no statements run.
+        ' If opening fails, the error is shown, the form closes and no statements run.
         If Not boolConnect Then
             Me.Cursor = Cursors.Default
+            MessageBox.Show(errorMsg, "Live Update", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
             Exit Sub
         End If

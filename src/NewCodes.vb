@@ -16,6 +16,7 @@ Public Class NewCodes
         Dim cmd As Object
         Me.Text = "New Codes - MSSQL"
         Dim stat As Boolean
+        Dim strError As String = ""
         ' The SQLite file decides the backend: when it exists, SQL Server is never tried.
         If File.Exists(Application.StartupPath + "\Database\lanveza.db3") Then
             Me.Text = "New Codes - SQLite"
@@ -24,7 +25,6 @@ Public Class NewCodes
             conn = New SQLiteConnection(strConn)
 
             cmd = New SQLiteCommand
-            Dim strError As String = ""
             Try
                 conn.Open()
                 transLite = conn.BeginTransaction()
@@ -43,7 +43,6 @@ Public Class NewCodes
             conn = New SqlConnection(strConn)
 
             cmd = New SqlCommand
-            Dim strError As String = ""
             Try
                 conn.Open()
                 trans = conn.BeginTransaction()
@@ -57,10 +56,11 @@ Public Class NewCodes
         End If
 
 
-        ' When the connection or transaction could not be opened, nothing has been changed and the
-        ' form just closes.
+        ' When the connection or transaction could not be opened, nothing has been changed: the
+        ' error is shown and the form closes.
         If Not stat Then
             Me.Cursor = Cursors.Default
+            MessageBox.Show(strError, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
             Exit Sub
         End If

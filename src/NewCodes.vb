@@ -8,7 +8,7 @@ Public Class NewCodes
     ''' <summary>
     ''' Work runs in Shown so the window is visible before the updates block the UI thread.
     ''' </summary>
-    Private Sub LiveUpdate_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub NewCodes_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Kept as Object so one late-bound code path drives either provider; this needs Option
         ' Strict Off.

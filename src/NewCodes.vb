@@ -112,7 +112,7 @@ Public Class NewCodes
                     .CommandText = line.Trim
                     .ExecuteNonQuery()
                 End With
-            Catch ex As exception
+            Catch ex As Exception
             End Try
             ' Advances once per statement, not once per script.
             pb.PerformStep()

@@ -12,7 +12,7 @@ Public Class LiveUpdate
     Private Sub LiveUpdate_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         ' Left as Object so the same late-bound calls drive either the SQLite or the SqlClient
         ' connection and command.
-        Dim conn = New Object
+        Dim conn As Object
         Dim cmd As Object
         Dim boolConnect As Boolean
         Dim errorMsg As String

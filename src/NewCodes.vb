@@ -12,7 +12,7 @@ Public Class NewCodes
 
         ' Kept as Object so one late-bound code path drives either provider; this needs Option
         ' Strict Off.
-        Dim conn As Object = New Object
+        Dim conn As Object
         Dim cmd As Object
         Me.Text = "New Codes - MSSQL"
         Dim stat As Boolean
